@@ -24,6 +24,8 @@ Partial Class Form1
         Me.OuvertureToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.FermetureCOM1ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.PoliceToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.VisuToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.DebugToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.Bgndserveur = New System.ComponentModel.BackgroundWorker
         Me.Txtactivity = New System.Windows.Forms.TextBox
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
@@ -51,7 +53,7 @@ Partial Class Form1
         '
         'MenuStrip1
         '
-        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.OuvertureToolStripMenuItem, Me.FermetureCOM1ToolStripMenuItem, Me.PoliceToolStripMenuItem, Me.VitesseToolStripMenuItem})
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.OuvertureToolStripMenuItem, Me.FermetureCOM1ToolStripMenuItem, Me.PoliceToolStripMenuItem, Me.VitesseToolStripMenuItem, Me.VisuToolStripMenuItem, Me.DebugToolStripMenuItem})
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Size = New System.Drawing.Size(594, 24)
@@ -75,6 +77,18 @@ Partial Class Form1
         Me.PoliceToolStripMenuItem.Name = "PoliceToolStripMenuItem"
         Me.PoliceToolStripMenuItem.Size = New System.Drawing.Size(46, 20)
         Me.PoliceToolStripMenuItem.Text = "Police"
+        '
+        'VisuToolStripMenuItem
+        '
+        Me.VisuToolStripMenuItem.Name = "VisuToolStripMenuItem"
+        Me.VisuToolStripMenuItem.Size = New System.Drawing.Size(39, 20)
+        Me.VisuToolStripMenuItem.Text = "Visu"
+        '
+        'DebugToolStripMenuItem
+        '
+        Me.DebugToolStripMenuItem.Name = "DebugToolStripMenuItem"
+        Me.DebugToolStripMenuItem.Size = New System.Drawing.Size(50, 20)
+        Me.DebugToolStripMenuItem.Text = "Debug"
         '
         'Bgndserveur
         '
@@ -226,6 +240,8 @@ Partial Class Form1
     Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
     Friend WithEvents ToolStripStatusLabel1 As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents PoliceToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents VisuToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DebugToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents FontDialog1 As System.Windows.Forms.FontDialog
     Friend WithEvents VitesseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem

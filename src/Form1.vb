@@ -69,6 +69,7 @@ Public Class Form1
             Else
                 My.Computer.FileSystem.RenameFile(filename, Date.Now.Year & "." & Date.Now.Month & "." & Date.Now.Day & "." & Date.Now.Hour & "." & Date.Now.Minute & "." & filename)
             End If
+            Bgndserveur.RunWorkerAsync()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -76,10 +77,10 @@ Public Class Form1
     Private Sub Bgndserveur_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles Bgndserveur.DoWork
         Call serveur_tcp_ip.modbus()
     End Sub
-    Private Sub VisuToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub VisuToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles VisuToolStripMenuItem.Click
         Base_access.Show()
     End Sub
-    Private Sub DebugToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DebugToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DebugToolStripMenuItem.Click
         My.Forms.Debug.Show()
     End Sub
     ''' <summary>
@@ -189,7 +190,7 @@ Public Class Form1
                 If valeurcom > 32767 Then valeurcom = valeurcom - 65536
                 ' Function 16 writes to the database, while function 6 writes to the in-memory
                 ' list that is saved on exit.
-                TData.RequeteQuery("BD1.mdb", "Table1", "UPDATE Table1 SET Table1.valeurs = " & valeurcom & " WHERE (((Table1.adresses)='%MW" & ADRESSE_DB1 & "'));", Base_access.DataGrid1)
+                TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & valeurcom & " WHERE (((Table1.adresses)='%MW" & ADRESSE_DB1 & "'));")
                 debugtxt = Date.Now & "Recu" & vbTab & "Ecriture du mot :%MW" & ADRESSE_DB1 & vbCrLf & debugtxt
             End If
             If Response(1) = 6 Then 'ecriture

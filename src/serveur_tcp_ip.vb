@@ -225,7 +225,7 @@ Module serveur_tcp_ip
                         End If
 
 
-                        TData.RequeteQuery("BD1.mdb", "Table1", "UPDATE Table1 SET Table1.valeurs = " & CStr(J0) & " WHERE (((Table1.adresses)='%MW" & CStr(k) & "'));", adr.DataGrid1)
+                        TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & CStr(J0) & " WHERE (((Table1.adresses)='%MW" & CStr(k) & "'));")
                         debugtxt = CStr(Date.Now) + "Recu" + vbTab + "Ecriture du mot :%MW" + CStr(k) + vbNewLine + debugtxt
 
                     End If
@@ -276,7 +276,7 @@ Module serveur_tcp_ip
 
                         J0 = t + u
 
-                        TData.RequeteQuery("BD1.mdb", "Table1", "UPDATE Table1 SET Table1.valeurs = " & CStr(J0) & " WHERE (((Table1.adresses)='%M" & CStr(k) & "'));", adr.DataGrid1)
+                        TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & CStr(J0) & " WHERE (((Table1.adresses)='%M" & CStr(k) & "'));")
                         debugtxt = CStr(Date.Now) + "Recu" + vbTab + "Ecriture du bit de mot :%M" + CStr(k) + vbNewLine + debugtxt
 
                     End If
