@@ -16,7 +16,7 @@ Public Class Form1
         Dim result As MsgBoxResult = MessageBox.Show("Voulez vous sauvegarder les modifications de nouvelles variable et valeur dans votre base donnée?", "Question", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         If (result = MsgBoxResult.Yes) Then
             Dim backupTxt As String = My.Application.Info.DirectoryPath & "\ValeuresAPI.Back.txt"
-            If My.Computer.FileSystem.FileExists(backupTxt) Then My.Computer.FileSystem.DeleteFile(backupTxt, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently)
+            If My.Computer.FileSystem.FileExists(backupTxt) Then My.Computer.FileSystem.DeleteFile(backupTxt, Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.DeletePermanently, Microsoft.VisualBasic.FileIO.UICancelOption.DoNothing)
             ' RenameFile takes only the new file name, not a path. Any previous backup is deleted
             ' first, so only one backup is kept.
             If My.Computer.FileSystem.FileExists(valeurAPITxt) Then My.Computer.FileSystem.RenameFile(valeurAPITxt, "ValeuresAPI.Back.txt")
