@@ -197,6 +197,11 @@ Public Class Automate
         Return Enumerable.Range(0, texte.Length \ 2).Select(Function(i) Convert.ToByte(texte.Substring(i * 2, 2), 16)).ToArray()
     End Function
 
+    ' The frame with its Modbus CRC appended.
+    Public Shared Function Trame(ByVal texte As String) As String
+        Return texte & BitConverter.ToString(Crc(Hexa(texte))).Replace("-", "")
+    End Function
+
     Public Shared Function Crc(ByVal octets As IEnumerable(Of Byte)) As Byte()
         Dim reste As Integer = &HFFFF
         For Each b As Byte In octets
