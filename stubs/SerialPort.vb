@@ -111,10 +111,5 @@ Namespace Global.System.IO.Ports
                 End If
             Loop
         End Sub
-
-        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-            _ouvert = False
-            MyBase.Dispose(disposing)
-        End Sub
     End Class
 End Namespace

@@ -17,7 +17,7 @@ Public Class Ecran
 
     Public Sub New()
         _xvfb = Automate.Lancer("Xvfb", Affichage & " -screen 0 1024x768x24", Path.GetTempPath())
-        Thread.Sleep(1500)
+        Automate.Attendre(Function() File.Exists("/tmp/.X11-unix/X" & Affichage.Substring(1)), "Xvfb")
         _openbox = Automate.Lancer("openbox", "", Path.GetTempPath())
         Thread.Sleep(1000)
     End Sub
