@@ -111,7 +111,8 @@ Public Class Automate
 
     ' Clicks at x, y in the main window's client area (menu: y = 16).
     Public Sub Cliquer(ByVal x As Integer, ByVal y As Integer)
-        Outil("xdotool", "windowactivate --sync " & Fenetre(Titre) & " mousemove --window " & Fenetre(Titre) & " " & x & " " & y & " click 1")
+        Dim fenetre As String = Automate.Fenetre(Titre)
+        Outil("xdotool", "windowactivate --sync " & fenetre & " mousemove --window " & fenetre & " " & x & " " & y & " click 1")
         Thread.Sleep(700)
     End Sub
 
