@@ -154,7 +154,7 @@ Public Class Form1
                         ReDim Preserve LesDonnees(LesDonnees.Length + 1)
                         LesDonnees(LesDonnees.Length - 2) = nomvar
                         LesDonnees(LesDonnees.Length - 1) = 1234
-                        valeurcom = 123
+                        valeurcom = 1234
                     Else
                         valeurcom = LesDonnees(VARNbmot + 1)
                     End If
@@ -209,18 +209,21 @@ Public Class Form1
             End If
             My.Computer.FileSystem.WriteAllText(filename, debugtxt, True, Encoding.Unicode)
             motdecom = motdecom + 1
-            ' The request counter is also stored as the value of %MW10.
+            ' The request counter is also stored as the value of %MW10, when the list holds it.
             Dim varnbcom As Integer = Array.IndexOf(LesDonnees, "%MW10") + 1
-            LesDonnees(varnbcom) = motdecom
+            If varnbcom > 0 Then LesDonnees(varnbcom) = motdecom
             SerialPort1.Close()
             interlock = False
             SerialPort1.Open()
             ToolStripStatusLabel1.Text = "COM1 Ouvert"
             ToolStripStatusLabel1.BackColor = Color.Green
         End If
-        SerialPort1.Close()
-        interlock = False
-        SerialPort1.Open()
+        ' A call that found the flag set leaves the port and the flag to the running handler.
+        If interlock = False Then
+            SerialPort1.Close()
+            interlock = False
+            SerialPort1.Open()
+        End If
     End Sub
     Private Sub OuvertureToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OuvertureToolStripMenuItem.Click
         Try

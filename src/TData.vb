@@ -129,6 +129,7 @@ End Function
 
         Exit Function
     Catch ex As Exception
+        MsgBox(ex.Message)
         CompactDB = False
         Exit Function
     End Try
@@ -183,7 +184,10 @@ End Function
     Dim INSstr As String
     ' Must run first: it builds CreaSQL and StrucSQL and sizes StrTSQL from NomTable's columns, so
     ' MaReq must return the same columns in the same order.
-    SQLSchema(Fichier, NomTable)
+    If SQLSchema(Fichier, NomTable) Is Nothing Then
+        objStreamWriter.Close()
+        Exit Function
+    End If
     objStreamWriter.WriteLine(CreaSQL)
     Dim conn As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Fichier & ";Persist Security Info=False")
 
@@ -196,19 +200,23 @@ End Function
         While (dta.Read())
             INSstr = "INSERT INTO " & NomTable & " " & StrucSQL & " VALUES ("
             For iCou As Integer = 0 To NombreChamp - 1
-                Select Case StrTSQL(iCou)
+                ' A NULL value is written as NULL, without quotes.
+                Dim CodeSQL As Integer = If(IsDBNull(dta.GetValue(iCou)), -1, StrTSQL(iCou))
+                Select Case CodeSQL
                     Case 1
                         INSstr &= "'"
                     Case 2
                         INSstr &= "'#"
                 End Select
-                If StrTSQL(iCou) = 1 Then
+                If CodeSQL = 1 Then
                     ' Only text columns get quotes doubled, e.g. O'Neil becomes 'O''Neil'.
                     INSstr &= Replace(dta.GetValue(iCou).ToString, "'", "''")
+                ElseIf CodeSQL = -1 Then
+                    INSstr &= "NULL"
                 Else
                     INSstr &= dta.GetValue(iCou)
                 End If
-                Select Case StrTSQL(iCou)
+                Select Case CodeSQL
                     Case 1
                         INSstr &= "'"
                     Case 2
@@ -287,8 +295,8 @@ End Function
 End Function
 
     ''' <summary>
-    ''' Returns nothing; its results are the module fields CreaSQL, StrucSQL and StrTSQL, which keep
-    ''' whatever was built so far if an error occurs.
+    ''' Returns True, or Nothing when an error is shown; its results are the module fields CreaSQL,
+    ''' StrucSQL and StrTSQL.
     ''' </summary>
     Function SQLSchema(ByVal Fichier As String, ByVal Table As String) As Object
 'Créer la requete de création de la table
@@ -322,6 +330,7 @@ End Function
             End If
         Next
         rst.Close()
+        SQLSchema = True
 
     Catch exp As Exception
         MsgBox(exp.Message)
@@ -357,15 +366,20 @@ End Function
         Case adTinyInt
         Case adNumeric
         Case adDate
-            ' Dates get quoting code 2 but no type name, so the numeric fallback below applies to
-            ' them.
+            TraduitAdStr = "DATETIME"
             StrTSQL(Index) = 2
         Case adCurrency
+            TraduitAdStr = "CURRENCY"
         Case adBinary
         Case adBoolean
+            TraduitAdStr = "BIT"
         Case adBSTR
+            TraduitAdStr = "VARCHAR"
+            StrTSQL(Index) = 1
         Case adChapter
         Case adChar
+            TraduitAdStr = "CHAR"
+            StrTSQL(Index) = 1
         Case adDBDate
         Case adDBTime
         Case adDBTimeStamp
@@ -377,7 +391,11 @@ End Function
         Case adIUnknown
         Case adLongVarBinary
         Case adLongVarChar
+            TraduitAdStr = "MEMO"
+            StrTSQL(Index) = 1
         Case adLongVarWChar
+            TraduitAdStr = "MEMO"
+            StrTSQL(Index) = 1
         Case adPropVariant
         Case adUnsignedBigInt
         Case adUnsignedInt
@@ -386,11 +404,15 @@ End Function
         Case adUserDefined
         Case adVarBinary
         Case adVarChar
+            TraduitAdStr = "VARCHAR"
+            StrTSQL(Index) = 1
         Case adVarNumeric
         Case adWChar
+            TraduitAdStr = "CHAR"
+            StrTSQL(Index) = 1
     End Select
-    ' Types without a name fall back to the enum's numeric value as text, e.g. adBoolean gives
-    ' "11".
+    ' Types without a name fall back to the enum's numeric value as text, e.g. adGUID gives
+    ' "72".
     If TraduitAdStr Is Nothing Then TraduitAdStr = Value
 End Function
 

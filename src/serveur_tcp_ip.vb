@@ -154,7 +154,8 @@ Module serveur_tcp_ip
 
                     If ReadHoldingRegister(7) = 3 Then '' Function code : Read Holding Registers
 
-                        ReadHoldingRegister(8) = 2 ''nombre d'octet a traiter (A càlculer!!)
+                        ReadHoldingRegister(5) = (j * 2 + 3) Mod 256 ''taille: unité, fonction, nombre d'octets et les mots (sans le CRC)
+                        ReadHoldingRegister(8) = (j * 2) Mod 256 ''nombre d'octet a traiter, 2 par mot
                         u = 9
 
                         ''au lieu de 8 * par 2(j) (2 octet par mot)...
@@ -228,6 +229,10 @@ Module serveur_tcp_ip
                         TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & CStr(J0) & " WHERE (((Table1.adresses)='%MW" & CStr(k) & "'));")
                         debugtxt = CStr(Date.Now) + "Recu" + vbTab + "Ecriture du mot :%MW" + CStr(k) + vbNewLine + debugtxt
 
+                        ''Acquittement: l'en-tête, la fonction, l'adresse et le nombre de mots (taille 6)
+                        Dim acquit() As Byte = {request(0), request(1), request(2), request(3), 0, 6, request(6), request(7), request(8), request(9), request(10), request(11)}
+                        stream.Write(acquit, 0, acquit.Length)
+
                     End If
 
 
@@ -235,7 +240,7 @@ Module serveur_tcp_ip
                     ''Fonction f, lecture
                     If ReadHoldingRegister(7) = 1 Then
 
-                        TData.RequeteQuery("BD1.mdb", "Table1", "SELECT Table1.valeurs FROM Table1 WHERE (((Table1.adresses)='%M" + CStr(ReadHoldingRegister(9)) & "'));", adr.DataGrid1)
+                        TData.RequeteQuery("BD1.mdb", "Table1", "SELECT Table1.valeurs FROM Table1 WHERE (((Table1.adresses)='%M" + CStr(k) & "'));", adr.DataGrid1)
                         ty = adr.DataGrid1(0, 0)
 
                         debugtxt = CStr(Date.Now) + vbTab + "Recu" + vbTab + "Lecture du bit de mot :%M" + CStr(k) & vbNewLine + debugtxt
@@ -257,8 +262,9 @@ Module serveur_tcp_ip
 
                         ReadHoldingRegister(9) = CByte(ty / 255)
                         ReadHoldingRegister(10) = CByte(0)
+                        ReadHoldingRegister(5) = 5 ''taille: unité, fonction, nombre d'octets et le mot
 
-                        stream.Write(ReadHoldingRegister, 0, ReadHoldingRegister.Length)
+                        stream.Write(ReadHoldingRegister, 0, 11)
 
                         debugtxt = CStr(Date.Now) + vbTab + "Envoi" + vbTab + "Le bit de mot :%M" + CStr(k) & " est égale à " & ty & CStr(vbNewLine) + debugtxt
 
@@ -279,6 +285,9 @@ Module serveur_tcp_ip
                         TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & CStr(J0) & " WHERE (((Table1.adresses)='%M" & CStr(k) & "'));")
                         debugtxt = CStr(Date.Now) + "Recu" + vbTab + "Ecriture du bit de mot :%M" + CStr(k) + vbNewLine + debugtxt
 
+                        ''Acquittement: la réponse reprend la demande
+                        stream.Write(request, 0, 12)
+
                     End If
 
 
@@ -292,7 +301,7 @@ Module serveur_tcp_ip
 
                     If port <> 502 Then
 
-                        For i = 0 To request.Length
+                        For i = 0 To request.Length - 6
                             debugtxt = debugtxt + (CStr(request(i)) & " ")
                             If Val(request(i)) + Val(request(i + 1)) + Val(request(i + 2)) + Val(request(i + 3)) + Val(request(i + 4)) + Val(request(i + 5)) = 0 Then Exit For
                         Next i

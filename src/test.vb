@@ -48,6 +48,8 @@ Module test
             End While
         Catch e As SocketException
             Console.WriteLine("SocketException: {0}", e)
+        Finally
+            If server IsNot Nothing Then server.Stop()
         End Try
         Console.WriteLine(ControlChars.Cr + "Hit enter to continue...")
         Console.Read()

@@ -23,11 +23,12 @@ Public Class SerieTests
 
     <Fact>
     Public Sub Fonction3LitLesValeursDuFichierEtAjouteLesAdressesInconnues()
-        Using api As New Automate("%MW0;5;" & vbCrLf & "%MW1;-1;" & vbCrLf & "%MW10;0;" & vbCrLf)
+        Using api As New Automate("%MW0;5;" & vbCrLf & "%MW1;-1;" & vbCrLf)
             api.Demarrer()
             api.OuvrirCOM1()
             Assert.Equal(Reponse("0103040005FFFF"), api.Serie("010300000002C40B"))
-            Assert.Equal(Reponse("010302007B"), api.Serie(Automate.Trame("010300630001")))
+            Assert.Equal(Reponse("01030204D2"), api.Serie(Automate.Trame("010300630001")))
+            Assert.Equal(Reponse("0103040005FFFF"), api.Serie("010300000002C40B"))
         End Using
     End Sub
 
