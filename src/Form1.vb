@@ -221,7 +221,6 @@ Public Class Form1
         ' A call that found the flag set leaves the port and the flag to the running handler.
         If interlock = False Then
             SerialPort1.Close()
-            interlock = False
             SerialPort1.Open()
         End If
     End Sub
