@@ -107,15 +107,15 @@ Public Class Form1
         If interlock = False Then
             interlock = True
             debugtxt = vbNullString
-            Dim Response(512) As Byte
+            Dim TrameRecue(512) As Byte
             Dim nbrecu As Integer = SerialPort1.BytesToRead
             ' Keeps at least indexes 0 to 8, so a short frame still reads zeros from bytes 2 to 8
             ' instead of throwing.
-            ReDim Response(Math.Max(nbrecu, 8))
-            SerialPort1.Read(Response, 0, nbrecu)
+            ReDim TrameRecue(Math.Max(nbrecu, 8))
+            SerialPort1.Read(TrameRecue, 0, nbrecu)
             Dim i As Integer = 0
             For i = 0 To nbrecu - 1
-                debugtxt &= "[" & Response(i) & "]"
+                debugtxt &= "[" & TrameRecue(i) & "]"
             Next
             debugtxt = "RX<==  " & debugtxt & vbCrLf
             Dim valeurcom As Long = 0
@@ -129,34 +129,34 @@ Public Class Form1
             Dim nbmot_a As Integer = 0
             Dim i2 As Integer = 0
             ' Address and word count are big-endian. For example, bytes 0 and 10 give 10.
-            ADRESSE_DB1_B = Response(2) * 256
-            ADRESSE_DB1_A = Response(3) Mod 256
-            nbmot_b = Response(4) * 256
-            nbmot_a = Response(5) Mod 256
+            ADRESSE_DB1_B = TrameRecue(2) * 256
+            ADRESSE_DB1_A = TrameRecue(3) Mod 256
+            nbmot_b = TrameRecue(4) * 256
+            nbmot_a = TrameRecue(5) Mod 256
             ADRESSE_DB1 = ADRESSE_DB1_B + ADRESSE_DB1_A
             NBMOT = nbmot_a + nbmot_b
             ' Frames under 8 bytes, and reads whose byte count would not fit in one byte (more
             ' than 127 words), get function code 0. No branch below handles code 0.
-            If nbrecu < 8 OrElse (Response(1) = 3 AndAlso NBMOT * 2 > Byte.MaxValue) Then Response(1) = 0
-            If Response(1) = 3 Then 'Lecture 
+            If nbrecu < 8 OrElse (TrameRecue(1) = 3 AndAlso NBMOT * 2 > Byte.MaxValue) Then TrameRecue(1) = 0
+            If TrameRecue(1) = 3 Then 'Lecture 
                 ' Reply layout is slave, function, byte count, 2 bytes per word, then 2 CRC bytes.
                 ' That is NBMOT*2+5 bytes, so the top index is NBMOT*2+4.
                 Dim ValOutRS((NBMOT * 2) + 4) As Byte
-                ValOutRS(0) = Response(0)
-                ValOutRS(1) = Response(1)
+                ValOutRS(0) = TrameRecue(0)
+                ValOutRS(1) = TrameRecue(1)
                 ValOutRS(2) = NBMOT * 2
                 i2 = 3
                 debugtxt = Date.Now & vbTab & "Recu" & vbTab & "Lecture du mot :%MW" & ADRESSE_DB1 & "(:" & NBMOT & ")" & vbCrLf & debugtxt
                 For i = 0 To NBMOT - 1
                     Dim nomvar As String = "%MW" & ADRESSE_DB1 + i
-                    Dim VARNbmot As Integer = Array.IndexOf(LesDonnees, nomvar)
-                    If VARNbmot < 0 Then
+                    Dim IndexVar As Integer = Array.IndexOf(LesDonnees, nomvar)
+                    If IndexVar < 0 Then
                         ReDim Preserve LesDonnees(LesDonnees.Length + 1)
                         LesDonnees(LesDonnees.Length - 2) = nomvar
                         LesDonnees(LesDonnees.Length - 1) = 1234
                         valeurcom = 1234
                     Else
-                        valeurcom = LesDonnees(VARNbmot + 1)
+                        valeurcom = LesDonnees(IndexVar + 1)
                     End If
                     ' A negative stored value is sent as its 16-bit two's complement. For example,
                     ' -1 becomes 65535, sent as 255, 255.
@@ -182,9 +182,9 @@ Public Class Form1
                 ValOutRS((NBMOT * 2) + 4) = CRC_Low
                 SerialPort1.Write(ValOutRS, 0, (NBMOT * 2) + 5)
             End If
-            If Response(1) = 16 Then 'ecriture
+            If TrameRecue(1) = 16 Then 'ecriture
                 ' Only the first register value, bytes 7 and 8, is used.
-                valeur1 = Response(7) * 256 : valeur2 = Response(8) Mod 256
+                valeur1 = TrameRecue(7) * 256 : valeur2 = TrameRecue(8) Mod 256
                 valeurcom = valeur1 + valeur2
                 ' Turns the 16-bit word back into a signed value. For example, 65535 becomes -1.
                 If valeurcom > 32767 Then valeurcom = valeurcom - 65536
@@ -193,17 +193,17 @@ Public Class Form1
                 TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & valeurcom & " WHERE (((Table1.adresses)='%MW" & ADRESSE_DB1 & "'));")
                 debugtxt = Date.Now & "Recu" & vbTab & "Ecriture du mot :%MW" & ADRESSE_DB1 & vbCrLf & debugtxt
             End If
-            If Response(1) = 6 Then 'ecriture
-                valeur1 = Response(4) * 256 : valeur2 = Response(5) Mod 256
+            If TrameRecue(1) = 6 Then 'ecriture
+                valeur1 = TrameRecue(4) * 256 : valeur2 = TrameRecue(5) Mod 256
                 valeurcom = valeur1 + valeur2
                 If valeurcom > 32767 Then valeurcom = valeurcom - 65536
-                Dim VARNbmot As Integer = Array.IndexOf(LesDonnees, "%MW" & ADRESSE_DB1)
-                If VARNbmot < 0 Then
+                Dim IndexVar As Integer = Array.IndexOf(LesDonnees, "%MW" & ADRESSE_DB1)
+                If IndexVar < 0 Then
                     ReDim Preserve LesDonnees(LesDonnees.Length + 1)
                     LesDonnees(LesDonnees.Length - 2) = "%MW" & ADRESSE_DB1
                     LesDonnees(LesDonnees.Length - 1) = valeurcom
                 Else
-                    LesDonnees(VARNbmot + 1) = valeurcom
+                    LesDonnees(IndexVar + 1) = valeurcom
                 End If
                 debugtxt = Date.Now & "Recu" & vbTab & "Ecriture du mot :%MW" & ADRESSE_DB1 & vbCrLf & debugtxt
             End If

@@ -243,10 +243,10 @@ End Function
 End Function
 
     ''' <summary>
-    ''' Appends to the collections without clearing them; WlwReq and TamponRequete stay
+    ''' Appends to the collections without clearing them; NomsRequetes and TamponRequete stay
     ''' index-aligned, name and text of each stored query. NombreEnr needs at least two slots.
     ''' </summary>
-    Function ListerTablesReq(ByVal Fichier As String, ByVal WlwTab As Collection, ByVal WlwReq As Collection, ByVal TamponRequete As Collection, ByVal NombreEnr() As Integer)
+    Function ListerTablesReq(ByVal Fichier As String, ByVal NomsTables As Collection, ByVal NomsRequetes As Collection, ByVal TamponRequete As Collection, ByVal NombreEnr() As Integer)
         'Liste les Objet d'une Base de données
     Dim i As Integer
     Dim conn As OleDb.OleDbConnection = Nothing
@@ -276,11 +276,11 @@ End Function
                 ' In the Procedures schema rowset, column 4 is the definition text and column 2
                 ' the name.
                 TamponRequete.Add(CStr(RequeteSh.Rows(i).ItemArray(4)))
-                WlwReq.Add(CStr(RequeteSh.Rows(i).ItemArray(2)))
+                NomsRequetes.Add(CStr(RequeteSh.Rows(i).ItemArray(2)))
             Next
             NombreEnr(0) = TableSh.Rows.Count() - 1
             For i = 0 To TableSh.Rows.Count() - 1
-                WlwTab.Add(CStr(TableSh.Rows(i).ItemArray(2)))
+                NomsTables.Add(CStr(TableSh.Rows(i).ItemArray(2)))
             Next
         Catch eQ As OleDbException
             MsgBox(eQ.Message)

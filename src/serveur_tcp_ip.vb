@@ -100,10 +100,10 @@ Module serveur_tcp_ip
 
 
 
-                    Dim ty As Long
+                    Dim valeurLue As Long
                     Dim o As Integer, u As Integer
                     Dim p As Integer, t As Integer
-                    Dim J0 As Long
+                    Dim valeurEcrite As Long
 
                     ''Total de mots/bits a traiter:
 
@@ -112,7 +112,7 @@ Module serveur_tcp_ip
                         Console.WriteLine("benoui") '' Le client veut quelque chose d'autre que des données
                     End If
 
-                    J0 = 0
+                    valeurEcrite = 0
                     o = 0
                     u = 0
                     k = 0
@@ -134,7 +134,7 @@ Module serveur_tcp_ip
                     ''Minimum limité a 32767, mais oon s'en fou...
 
 
-                    Dim ReadHoldingRegister(j * 2 + 10) As Byte
+                    Dim Reponse(j * 2 + 10) As Byte
 
                     Dim answerData(j - 1) As Byte
 
@@ -149,13 +149,13 @@ Module serveur_tcp_ip
                     '8  nb de BIT lus...., 115, 230,10,1
 
                     For i = 0 To 10
-                        ReadHoldingRegister(i) = request(i)  ''Byte array copy
+                        Reponse(i) = request(i)  ''Byte array copy
                     Next i
 
-                    If ReadHoldingRegister(7) = 3 Then '' Function code : Read Holding Registers
+                    If Reponse(7) = 3 Then '' Function code : Read Holding Registers
 
-                        ReadHoldingRegister(5) = (j * 2 + 3) Mod 256 ''taille: unité, fonction, nombre d'octets et les mots (sans le CRC)
-                        ReadHoldingRegister(8) = (j * 2) Mod 256 ''nombre d'octet a traiter, 2 par mot
+                        Reponse(5) = (j * 2 + 3) Mod 256 ''taille: unité, fonction, nombre d'octets et les mots (sans le CRC)
+                        Reponse(8) = (j * 2) Mod 256 ''nombre d'octet a traiter, 2 par mot
                         u = 9
 
                         ''au lieu de 8 * par 2(j) (2 octet par mot)...
@@ -164,21 +164,21 @@ Module serveur_tcp_ip
 
                         For i = 0 To j - 1
 
-                            ty = TData.ReadData("BD1.mdb", "SELECT Table1.valeurs FROM Table1 WHERE (((Table1.adresses)='%MW" + CStr(k + i) & "'));")
+                            valeurLue = TData.ReadData("BD1.mdb", "SELECT Table1.valeurs FROM Table1 WHERE (((Table1.adresses)='%MW" + CStr(k + i) & "'));")
 
 
                             '' A cause dus signe...
                             '' bon pour du positif seul..
 
-                            If Str(ty)(0) = "-" Then
-                                ty = CLng(Str(ty).Replace("-", ""))
-                                ty = 65536 - ty
+                            If Str(valeurLue)(0) = "-" Then
+                                valeurLue = CLng(Str(valeurLue).Replace("-", ""))
+                                valeurLue = 65536 - valeurLue
                             End If
 
-                            ReadHoldingRegister(u) = CByte(ty \ 256)
-                            ReadHoldingRegister(u + 1) = CByte(ty Mod 256)
+                            Reponse(u) = CByte(valeurLue \ 256)
+                            Reponse(u + 1) = CByte(valeurLue Mod 256)
 
-                            debugtxt = CStr(Date.Now) + vbTab + "Prepare l'envoi" + vbTab + "Du mot %MW" + CStr(k + i) & " égale à " & ty & CStr(vbNewLine) + debugtxt
+                            debugtxt = CStr(Date.Now) + vbTab + "Prepare l'envoi" + vbTab + "Du mot %MW" + CStr(k + i) & " égale à " & valeurLue & CStr(vbNewLine) + debugtxt
 
                             u = u + 2 ''de deux en deux octets...
 
@@ -191,42 +191,42 @@ Module serveur_tcp_ip
 
 
                         ''Byte array copy jusqu'à octet 2 avant fin 
-                        For i = 0 To ReadHoldingRegister.Length - 3
+                        For i = 0 To Reponse.Length - 3
 
-                            chaine += Chr(ReadHoldingRegister(i))
+                            chaine += Chr(Reponse(i))
 
                         Next i
 
-                        CRC16.CRC_16(chaine, ReadHoldingRegister.Length - 2)
+                        CRC16.CRC_16(chaine, Reponse.Length - 2)
 
-                        ReadHoldingRegister(ReadHoldingRegister.Length - 2) = CRC16.CRC_High
-                        ReadHoldingRegister(ReadHoldingRegister.Length - 1) = CRC16.CRC_Low
+                        Reponse(Reponse.Length - 2) = CRC16.CRC_High
+                        Reponse(Reponse.Length - 1) = CRC16.CRC_Low
 
                         '' Envoi du bits...
 
-                        stream.Write(ReadHoldingRegister, 0, ReadHoldingRegister.Length)
+                        stream.Write(Reponse, 0, Reponse.Length)
 
                     End If
 
                     '' Permet de demander l'écriture de mots
                     'Ecriture..
-                    If ReadHoldingRegister(7) = 16 Then
+                    If Reponse(7) = 16 Then
 
                         ''On ne traite qu'un mot en EC a la fois..
                         ''On traite a la volée
                         t = request(13) * 256
                         u = request(14) Mod 256
 
-                        J0 = t + u
+                        valeurEcrite = t + u
 
                         ''Gestion du sens ie du double complement (>32767 *2)
 
-                        If J0 > 32767 Then
-                            J0 -= 65536
+                        If valeurEcrite > 32767 Then
+                            valeurEcrite -= 65536
                         End If
 
 
-                        TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & CStr(J0) & " WHERE (((Table1.adresses)='%MW" & CStr(k) & "'));")
+                        TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & CStr(valeurEcrite) & " WHERE (((Table1.adresses)='%MW" & CStr(k) & "'));")
                         debugtxt = CStr(Date.Now) + "Recu" + vbTab + "Ecriture du mot :%MW" + CStr(k) + vbNewLine + debugtxt
 
                         ''Acquittement: l'en-tête, la fonction, l'adresse et le nombre de mots (taille 6)
@@ -238,10 +238,10 @@ Module serveur_tcp_ip
 
                     ''Permet de demander la lecture ou l'écriture du bit de mot!
                     ''Fonction f, lecture
-                    If ReadHoldingRegister(7) = 1 Then
+                    If Reponse(7) = 1 Then
 
                         TData.RequeteQuery("BD1.mdb", "Table1", "SELECT Table1.valeurs FROM Table1 WHERE (((Table1.adresses)='%M" + CStr(k) & "'));", adr.DataGrid1)
-                        ty = adr.DataGrid1(0, 0)
+                        valeurLue = adr.DataGrid1(0, 0)
 
                         debugtxt = CStr(Date.Now) + vbTab + "Recu" + vbTab + "Lecture du bit de mot :%M" + CStr(k) & vbNewLine + debugtxt
 
@@ -254,35 +254,35 @@ Module serveur_tcp_ip
 
                         '29 ff 1    3  0  xx     
 
-                        ReadHoldingRegister(8) = 2
+                        Reponse(8) = 2
                         '' Il retourne un mot de 2 octets de courte durée sur mon Api
                         'donc renvoyé ainsi (signé???)0 01
                         'ff 0 ff 0  supose on a un bit à 0 ou 1
                         ''Il y a 5 bits par octet si 5 bit, 01011
 
-                        ReadHoldingRegister(9) = CByte(ty / 255)
-                        ReadHoldingRegister(10) = CByte(0)
-                        ReadHoldingRegister(5) = 5 ''taille: unité, fonction, nombre d'octets et le mot
+                        Reponse(9) = CByte(valeurLue / 255)
+                        Reponse(10) = CByte(0)
+                        Reponse(5) = 5 ''taille: unité, fonction, nombre d'octets et le mot
 
-                        stream.Write(ReadHoldingRegister, 0, 11)
+                        stream.Write(Reponse, 0, 11)
 
-                        debugtxt = CStr(Date.Now) + vbTab + "Envoi" + vbTab + "Le bit de mot :%M" + CStr(k) & " est égale à " & ty & CStr(vbNewLine) + debugtxt
+                        debugtxt = CStr(Date.Now) + vbTab + "Envoi" + vbTab + "Le bit de mot :%M" + CStr(k) & " est égale à " & valeurLue & CStr(vbNewLine) + debugtxt
 
                     End If
 
 
                     '09/08/2005
                     '06/10/2005
-                    If ReadHoldingRegister(7) = 5 Then
+                    If Reponse(7) = 5 Then
 
                         ''On ne traite qu'un mot en EC a la fois..
                         ''On traite a la volée
                         t = request(11)
                         u = request(10)
 
-                        J0 = t + u
+                        valeurEcrite = t + u
 
-                        TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & CStr(J0) & " WHERE (((Table1.adresses)='%M" & CStr(k) & "'));")
+                        TData.RequeteNonQuery("BD1.mdb", "UPDATE Table1 SET Table1.valeurs = " & CStr(valeurEcrite) & " WHERE (((Table1.adresses)='%M" & CStr(k) & "'));")
                         debugtxt = CStr(Date.Now) + "Recu" + vbTab + "Ecriture du bit de mot :%M" + CStr(k) + vbNewLine + debugtxt
 
                         ''Acquittement: la réponse reprend la demande
