@@ -107,7 +107,7 @@ Public Class Form1
         If interlock = False Then
             interlock = True
             debugtxt = vbNullString
-            Dim TrameRecue(512) As Byte
+            Dim TrameRecue() As Byte
             Dim nbrecu As Integer = SerialPort1.BytesToRead
             ' Keeps at least indexes 0 to 8, so a short frame still reads zeros from bytes 2 to 8
             ' instead of throwing.

@@ -7,18 +7,12 @@ Imports ADODB.DataTypeEnum
 Imports System.IO
 Imports System.data
 Module TData
-    Dim FichierMDB As String
     Dim ObjetDataSet As New DataSet
-    Dim TableLue As String
-    Dim SQLString As String
-    Dim _Table As Boolean
     Dim ObjetConnection As OleDbConnection
     Dim ObjetCommand As OleDbCommand
     Dim ObjetDataAdapter As OleDbDataAdapter
     Dim strConn As String
     Dim ObjetCB As OleDbCommandBuilder
-    Dim NbEnregis As Integer
-    Dim ErrorS As Boolean
     ''' <summary>
     ''' Filled by SQLSchema and read afterwards by ExportSQL: CreaSQL holds the CREATE TABLE text,
     ''' StrucSQL the column list in brackets.
@@ -138,7 +132,6 @@ End Function
     Function ExportCSv(ByVal Fichier As String, ByVal MaReq As String, ByVal FichierCSV As String) As Boolean
 'Créer un fichier Csv à partir d'un fichier Access
 
-    Dim ExportOk As [Boolean] = False
     Dim ValeurData As String = Nothing
     Dim conn As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Fichier & ";Persist Security Info=False")
     ' The file is created or overwritten before the query runs, so a failed query still leaves an
@@ -178,7 +171,6 @@ End Function
         'Créer un fichier SQL à partir d'un fichier Access
     Dim objStreamWriter As New StreamWriter(FichierSQL)
     ExportSQL = False
-    Dim TableSh As DataTable = Nothing
     Dim NombreChamp As Integer
     Dim ValeurData As String = Nothing
     Dim INSstr As String
@@ -253,8 +245,6 @@ End Function
     Dim TableSh As DataTable = Nothing
     Dim RequeteSh As DataTable = Nothing
     conn = Nothing
-    Dim rstSQLSchema As recordset = Nothing
-    Dim Suc As Boolean
 
     Try
 
@@ -449,7 +439,7 @@ End Function
 
     Finally
         If Not ConnexionLecture Is Nothing Then _
-        CType(ConnexionLecture, IDisposable).Dispose()
+        ConnexionLecture.Dispose()
     End Try
 End Function
 

@@ -136,7 +136,6 @@ Module serveur_tcp_ip
 
                     Dim Reponse(j * 2 + 10) As Byte
 
-                    Dim answerData(j - 1) As Byte
 
                     i = 0
 
@@ -160,7 +159,7 @@ Module serveur_tcp_ip
 
                         ''au lieu de 8 * par 2(j) (2 octet par mot)...
                         '' DE 0 AU NB  de Mots....
-                        debugtxt = CStr(Date.Now) + vbTab + "Recu" + vbTab + "Lecture du mot :%MW" + CStr(k) & "(:" & j & ")" & CStr(vbNewLine) + debugtxt
+                        debugtxt = CStr(Date.Now) + vbTab + "Recu" + vbTab + "Lecture du mot :%MW" + CStr(k) & "(:" & j & ")" & vbNewLine + debugtxt
 
                         For i = 0 To j - 1
 
@@ -178,7 +177,7 @@ Module serveur_tcp_ip
                             Reponse(u) = CByte(valeurLue \ 256)
                             Reponse(u + 1) = CByte(valeurLue Mod 256)
 
-                            debugtxt = CStr(Date.Now) + vbTab + "Prepare l'envoi" + vbTab + "Du mot %MW" + CStr(k + i) & " égale à " & valeurLue & CStr(vbNewLine) + debugtxt
+                            debugtxt = CStr(Date.Now) + vbTab + "Prepare l'envoi" + vbTab + "Du mot %MW" + CStr(k + i) & " égale à " & valeurLue & vbNewLine + debugtxt
 
                             u = u + 2 ''de deux en deux octets...
 
@@ -261,12 +260,12 @@ Module serveur_tcp_ip
                         ''Il y a 5 bits par octet si 5 bit, 01011
 
                         Reponse(9) = CByte(valeurLue / 255)
-                        Reponse(10) = CByte(0)
+                        Reponse(10) = 0
                         Reponse(5) = 5 ''taille: unité, fonction, nombre d'octets et le mot
 
                         stream.Write(Reponse, 0, 11)
 
-                        debugtxt = CStr(Date.Now) + vbTab + "Envoi" + vbTab + "Le bit de mot :%M" + CStr(k) & " est égale à " & valeurLue & CStr(vbNewLine) + debugtxt
+                        debugtxt = CStr(Date.Now) + vbTab + "Envoi" + vbTab + "Le bit de mot :%M" + CStr(k) & " est égale à " & valeurLue & vbNewLine + debugtxt
 
                     End If
 
